@@ -302,7 +302,8 @@ Public Class FrmMain
 
     Public Sub ProgrammingExitedHandler(ByVal sender As Object, ByVal e As EventArgs)
         ' Exited is raised on a worker thread, so the UI work is marshalled through
-        ' EndProgramming.
+        ' EndProgramming. Exited can come before the last output lines: WaitForExit waits for them.
+        CType(sender, System.Diagnostics.Process).WaitForExit()
         EndProgramming()
     End Sub
 
