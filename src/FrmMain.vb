@@ -175,9 +175,10 @@ Public Class FrmMain
     End Function
 
     Private Sub BtOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtOpen.Click
-        OpenFileDialog.ShowDialog()
-        TbFile.Text = OpenFileDialog.FileName
-        AddStatus("Select: " & OpenFileDialog.FileName)
+        If OpenFileDialog.ShowDialog() = DialogResult.OK Then
+            TbFile.Text = OpenFileDialog.FileName
+            AddStatus("Select: " & OpenFileDialog.FileName)
+        End If
     End Sub
 #End Region
 

@@ -41,8 +41,8 @@ Public Class FrmMainTests
         Assert.Contains(text, form.TbStatus.Text)
     End Sub
 
-    ' Answers the next modal dialog: types the answer where its focus is, if any, and presses OK.
-    Private Sub Answer(ByVal text As String)
+    ' Answers the next modal dialog: types the answer where its focus is, if any, and presses OK, or Cancel.
+    Private Sub Answer(ByVal text As String, Optional ByVal ok As Boolean = True)
         Dim timer As New Timer With {.Interval = 200}
         AddHandler timer.Tick, Sub()
                                    timer.Stop()
@@ -50,7 +50,11 @@ Public Class FrmMainTests
                                    If text IsNot Nothing Then
                                        dialog.ActiveControl.Text = text
                                    End If
-                                   dialog.AcceptButton.PerformClick()
+                                   If ok Then
+                                       dialog.AcceptButton.PerformClick()
+                                   Else
+                                       dialog.CancelButton.PerformClick()
+                                   End If
                                End Sub
         timer.Start()
     End Sub
@@ -124,6 +128,13 @@ Public Class FrmMainTests
         form.BtOpen.PerformClick()
         Assert.Equal(hex, form.TbFile.Text)
         Assert.Contains("- Select: " & hex, form.TbStatus.Text)
+
+        ' cancelling keeps the file that the settings brought back
+        Application.UserAppDataRegistry.SetValue("File", hex)
+        Start()
+        Answer(Nothing, False)
+        form.BtOpen.PerformClick()
+        Assert.Equal(hex, form.TbFile.Text)
     End Sub
 
     <Fact>
