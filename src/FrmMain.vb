@@ -254,8 +254,9 @@ Public Class FrmMain
                     'close the serial port
                     SerialPort1.Close()
                     AddStatus("Close: " & CombPort.Text)
-                Catch
-                    AddStatus("Failed to open: " & CombPort.Text)
+                Catch ex As Exception
+                    SerialPort1.Close()
+                    AddStatus("Failed: " & CombPort.Text & " - " & ex.Message)
                 End Try
             End If
 

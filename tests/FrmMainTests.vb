@@ -67,6 +67,7 @@ Public Class FrmMainTests
     End Function
 
     Private Sub Program(ByVal port As String)
+        form.TbStatus.Clear()
         form.TbFile.Text = WriteHex()
         form.CombPort.Text = port
         form.BtProg.PerformClick()
@@ -224,11 +225,34 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub PortThatCannotBeOpenedIsReportedAndProgrammingGoesOn()
+    Public Sub PreStringFailuresAreReportedAndProgrammingGoesOn()
         Start()
         form.CbPreString.Checked = True
         Program("/dev/ttyUSB99")
-        Assert.Contains("- Baud: 115200" & vbCrLf & "- Failed to open: /dev/ttyUSB99", form.TbStatus.Text)
+        Assert.Contains("- Baud: 115200" & vbCrLf & "- Failed: /dev/ttyUSB99 - ", form.TbStatus.Text)
         Assert.Contains("Programming 16 bytes at 0x00100 - 0x0010F PASS", form.TbStatus.Text)
+
+        ' a baud rate that is no number
+        form.CombBaud.Text = "fast"
+        Program(boardPort)
+        Assert.Contains("- Failed: " & boardPort & " - Conversion from string ""fast""", form.TbStatus.Text)
+
+        ' a line that drops once it is open: the write error is told and the port closed again
+        Dim port As String = Path.Combine(work, "port")
+        Dim line As Diagnostics.Process = Diagnostics.Process.Start("socat", "-u pty,raw,echo=0,link=" & port & " OPEN:/dev/null")
+        Do Until File.Exists(port)
+            Threading.Thread.Sleep(10)
+        Loop
+        AddHandler form.TbStatus.TextChanged, Sub()
+                                                  If form.TbStatus.Text.EndsWith("- Open: " & port & vbCrLf) Then
+                                                      line.Kill()
+                                                      line.WaitForExit()
+                                                  End If
+                                              End Sub
+        form.CombBaud.Text = ""
+        form.TbString.Text = "boot"
+        Program(port)
+        Assert.Contains("- Open: " & port & vbCrLf & "- Write: boot" & vbCrLf & "- Failed: " & port & " - ", form.TbStatus.Text)
+        Assert.False(form.SerialPort1.IsOpen)
     End Sub
 End Class
