@@ -255,8 +255,12 @@ Public Class FrmMain
                     SerialPort1.Close()
                     AddStatus("Close: " & CombPort.Text)
                 Catch ex As Exception
-                    SerialPort1.Close()
-                    AddStatus("Failed: " & CombPort.Text & " - " & ex.Message)
+                    If SerialPort1.IsOpen Then
+                        SerialPort1.Close()
+                        AddStatus("Failed to write: " & CombPort.Text & " - " & ex.Message)
+                    Else
+                        AddStatus("Failed to open: " & CombPort.Text & " - " & ex.Message)
+                    End If
                 End Try
             End If
 

@@ -229,13 +229,13 @@ Public Class FrmMainTests
         Start()
         form.CbPreString.Checked = True
         Program("/dev/ttyUSB99")
-        Assert.Contains("- Baud: 115200" & vbCrLf & "- Failed: /dev/ttyUSB99 - ", form.TbStatus.Text)
+        Assert.Contains("- Baud: 115200" & vbCrLf & "- Failed to open: /dev/ttyUSB99 - ", form.TbStatus.Text)
         Assert.Contains("Programming 16 bytes at 0x00100 - 0x0010F PASS", form.TbStatus.Text)
 
         ' a baud rate that is no number
         form.CombBaud.Text = "fast"
         Program(boardPort)
-        Assert.Contains("- Failed: " & boardPort & " - Conversion from string ""fast""", form.TbStatus.Text)
+        Assert.Contains("- Failed to open: " & boardPort & " - Conversion from string ""fast""", form.TbStatus.Text)
 
         ' a line that drops once it is open: the write error is told and the port closed again
         Dim port As String = Path.Combine(work, "port")
@@ -252,7 +252,7 @@ Public Class FrmMainTests
         form.CombBaud.Text = ""
         form.TbString.Text = "boot"
         Program(port)
-        Assert.Contains("- Open: " & port & vbCrLf & "- Write: boot" & vbCrLf & "- Failed: " & port & " - ", form.TbStatus.Text)
+        Assert.Contains("- Open: " & port & vbCrLf & "- Write: boot" & vbCrLf & "- Failed to write: " & port & " - ", form.TbStatus.Text)
         Assert.False(form.SerialPort1.IsOpen)
     End Sub
 End Class
