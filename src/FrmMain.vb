@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 Public Class FrmMain
 #Region "variable and function declaration"
     ' variables ----------------------------------------------------------------
-    Private avrispPath As String = ""
+    Private batchispPath As String = ""
     Private Shared programmingOutput As StringBuilder = Nothing
 
     ' delegates ----------------------------------------------------------------
@@ -88,8 +88,8 @@ Public Class FrmMain
             WriteToRegistry("FlipPath", flippath)
         End If
         If System.IO.File.Exists(flippath & "\bin\batchisp.exe") = True Then
-            avrispPath = flippath & "\bin\batchisp.exe"
-            AddStatus("""batchisp.exe"" found at: " & avrispPath)
+            batchispPath = flippath & "\bin\batchisp.exe"
+            AddStatus("""batchisp.exe"" found at: " & batchispPath)
         Else
             AddStatus("The ""batchisp.exe"" is not found in the Flip install directory. Plese reinstall Flip!")
             ' erase the registry entry
@@ -101,7 +101,7 @@ Public Class FrmMain
             AddStatus("""ATxmega128A1.xml"" found at: " & flippath & "\bin\PartDescriptionFiles\ATxmega128A1.xml")
 
             ' check if everything is ok -> activate program-button
-            If avrispPath <> "" Then
+            If batchispPath <> "" Then
                 BtProg.Enabled = True
             End If
         Else
@@ -271,7 +271,7 @@ Public Class FrmMain
             ' Programming always runs at 115200 baud, whatever the trigger baud is. The hex path
             ' is quoted so that paths with spaces work.
             Process = New System.Diagnostics.Process
-            Process.StartInfo.FileName = avrispPath
+            Process.StartInfo.FileName = batchispPath
             Process.StartInfo.Arguments = command
             Process.StartInfo.UseShellExecute = False
             Process.StartInfo.RedirectStandardOutput = True
