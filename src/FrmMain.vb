@@ -186,7 +186,7 @@ Public Class FrmMain
     Private Sub BtProg_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtProg.Click
 
         Dim command As String
-        Dim timestring As String
+        Dim preString As String
         Dim Process As System.Diagnostics.Process
 
         If System.IO.File.Exists(TbFile.Text) And CombPort.Text <> "" Then
@@ -237,20 +237,20 @@ Public Class FrmMain
                     SerialPort1.Open()
                     AddStatus("Open: " & CombPort.Text)
 
-                    timestring = TbString.Text
+                    preString = TbString.Text
                     ' AppendText is used instead of AddStatus so the CR/LF markers stay on the
                     ' same line.
-                    TbStatus.AppendText("- Write: " & timestring)
+                    TbStatus.AppendText("- Write: " & preString)
                     If CbCr.Checked = True Then
-                        timestring = timestring & vbCr
+                        preString = preString & vbCr
                         TbStatus.AppendText(" -CR-")
                     End If
                     If CbLf.Checked = True Then
-                        timestring = timestring & vbLf
+                        preString = preString & vbLf
                         TbStatus.AppendText(" -LF-")
                     End If
                     TbStatus.AppendText(vbNewLine)
-                    SerialPort1.Write(timestring)
+                    SerialPort1.Write(preString)
                     'close the serial port
                     SerialPort1.Close()
                     AddStatus("Close: " & CombPort.Text)
