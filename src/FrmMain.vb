@@ -333,13 +333,12 @@ Public Class FrmMain
     End Sub
 
     ' invokes the function if it is not called from the main thread
-    Private Sub UpdateTextBox(ByVal Tex As String)
+    Private Sub UpdateTextBox(ByVal [Text] As String)
         If Me.InvokeRequired Then
             Dim d As New UpdateTextBoxDelegate(AddressOf UpdateTextBox)
-            Dim args As Object() = New Object() {Tex}
-            Me.Invoke(d, args)
+            Me.Invoke(d, New Object() {[Text]})
         Else
-            TbStatus.AppendText(Tex & Environment.NewLine)
+            TbStatus.AppendText([Text] & Environment.NewLine)
         End If
     End Sub
 #End Region
